@@ -47,7 +47,7 @@ Public Class Form1
     End Sub
     Private Sub cmdOpenLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOpenLog.Click
         Try
-            Process.Start("explorer", strPath)
+            Process.Start("explorer", """" & strPath & """")
         Catch ex As Exception
             MsgBox(ex.Message, 48, "Messaggio da TestConnessionNet")
         End Try
