@@ -186,6 +186,7 @@ Public Class Form1
             edLog.Text = edLog.Text & vbCrLf & "Errore: " & ex.Message
         Finally
             Me.Cursor = Cursors.Default
+            cn.Close() ' an error skips the close in the loop; closing a closed connection does nothing
             ' Runs even after an error, so the saved log includes the error line. The file is
             ' overwritten on every run, and a write failure is swallowed, leaving no save note.
             Try

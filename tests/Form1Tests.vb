@@ -13,10 +13,10 @@ Public Class Form1Tests
         Environment.SetEnvironmentVariable("XDG_DATA_HOME", dataHome)
     End Sub
 
-    Private Shared Function Press(ByVal button As String, Optional ByVal query As String = "SELECT top 1 * FROM testmag") As String
+    Private Shared Function Press(ByVal button As String, Optional ByVal query As String = "SELECT top 1 * FROM testmag", Optional ByVal settings As String = "") As String
         Using form As New Form1
             form.Show()
-            form.Controls("edConn").Text = "Server=127.0.0.1," & port & ";Database=PROVA;UID=sa;pwd=;Connect Timeout=30;"
+            form.Controls("edConn").Text = "Server=127.0.0.1," & port & ";Database=PROVA;UID=sa;pwd=;Connect Timeout=30;" & settings
             form.Controls("edQuery").Text = query
             form.Controls("edQuery2").Text = query
             CType(form.Controls(button), Button).PerformClick()
@@ -77,12 +77,15 @@ Public Class Form1Tests
     <Fact>
     Public Sub QueryOnAMissingTableEndsInTheErrorLineAndIsSaved()
         Dim log As String
+        ' With a pool of one, the next run can open only if the failed run closed its connection.
+        Dim onePool As String = "Max Pool Size=1;Connect Timeout=3;"
         Using closer As Timer = CloseMessageBoxes()
-            log = Press("cmdTest1", "SELECT * FROM nosuch")
+            log = Press("cmdTest1", "SELECT * FROM nosuch", onePool)
+            Assert.Contains("Errore: Invalid object name 'nosuch'.", File.ReadAllText(Path.Combine(logFolder, "TestConnessioniNet.log")))
+            Assert.Contains("Test ultimato", Press("cmdTest", settings:=onePool))
         End Using
         Assert.Contains("Errore: Invalid object name 'nosuch'.", log)
         Assert.DoesNotContain("Test ultimato", log)
-        Assert.Contains("Errore: Invalid object name 'nosuch'.", File.ReadAllText(Path.Combine(logFolder, "TestConnessioniNet.log")))
     End Sub
 
     <Fact>
