@@ -19,7 +19,7 @@ Public Class Form1
             ' edLog is anchored top and bottom, so it grows with this height.
             Me.Height = Screen.PrimaryScreen.WorkingArea.Height
         Catch ex As Exception
-            MsgBox(ex.Message, 48, "Messaggio da TestConnessionNet")
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Messaggio da TestConnessionNet")
         End Try
     End Sub
 
@@ -27,7 +27,7 @@ Public Class Form1
         Try
             Me.Esegui()
         Catch ex As Exception
-            MsgBox(ex.Message, 48, "Messaggio da TestConnessionNet")
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Messaggio da TestConnessionNet")
         End Try
     End Sub
 
@@ -35,21 +35,21 @@ Public Class Form1
         Try
             Me.Esegui(True)
         Catch ex As Exception
-            MsgBox(ex.Message, 48, "Messaggio da TestConnessionNet")
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Messaggio da TestConnessionNet")
         End Try
     End Sub
     Private Sub cmdTest2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdTest2.Click
         Try
             Me.Esegui(False, True)
         Catch ex As Exception
-            MsgBox(ex.Message, 48, "Messaggio da TestConnessionNet")
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Messaggio da TestConnessionNet")
         End Try
     End Sub
     Private Sub cmdOpenLog_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles cmdOpenLog.Click
         Try
             Process.Start("explorer", """" & strPath & """")
         Catch ex As Exception
-            MsgBox(ex.Message, 48, "Messaggio da TestConnessionNet")
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Messaggio da TestConnessionNet")
         End Try
     End Sub
 
@@ -182,7 +182,7 @@ Public Class Form1
             Next
             edLog.Text = edLog.Text & vbCrLf & "Test ultimato"
         Catch ex As Exception
-            MsgBox(ex.Message, 48, "Messaggio da TestConnessionNet")
+            MsgBox(ex.Message, MsgBoxStyle.Exclamation, "Messaggio da TestConnessionNet")
             edLog.Text = edLog.Text & vbCrLf & "Errore: " & ex.Message
         Finally
             Me.Cursor = Cursors.Default
