@@ -73,10 +73,9 @@ Public Class Form1
         cn.ConnectionString = edConn.Text.Trim
 
         Dim timeop, timeclose, timequery As Double
-        ' False converts to 0, so all three timings start at zero.
-        timeop = False
-        timeclose = False
-        timequery = False
+        timeop = 0
+        timeclose = 0
+        timequery = 0
 
         Dim d1, d2, d3, d4 As Date
         Dim sAssembly As String = ""
